@@ -91,6 +91,7 @@ Public Class BP_RangeAVGChart
         oG.Clear(PicColor)
         oG.Flush()
         Me.Invalidate()
+        Return True
     End Function
 
     Public Function initializeChart() As Boolean

@@ -1,6 +1,5 @@
 <Serializable()> _
 <ComClass()> _
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
 Public Class BP_ScatterAVGChart
     Inherits System.Windows.Forms.UserControl
 
@@ -105,8 +104,7 @@ Public Class BP_ScatterAVGChart
     Public Function clearData() As Boolean
         ' Init
         Yscale_Max = 0
-        ' Resetting Yscale_Max lets the non-fixed scale be recomputed from new points. The
-        ' function has no Return, so callers always receive False.
+        ' Resetting Yscale_Max lets the non-fixed scale be recomputed from new points.
         DrawPoint.Clear()
         HPoint.Clear()
         SysAVGPoint.Clear()
@@ -129,7 +127,7 @@ Public Class BP_ScatterAVGChart
 
 
         Invalidate() ' needed -- draw blank canvas
-
+        Return True
     End Function
 
     '!--------------------------------------------------------------------------------------------
@@ -1029,6 +1027,40 @@ Public Class BP_ScatterAVGChart
             oG.FillRectangle(oSolidBrush, LBoundary, YAxisPoint(Me.Sys_UTarget), PictureMain.Width - (LBoundary + RBoundary), YAxisPoint(Me.Dia_LTarget) - YAxisPoint(Me.Sys_UTarget))
         End If
     End Sub
+
+    '!--------------------------------------------------------------------------------------------
+    '! Function : getPointArry_0 and its kin
+    '! Abstract : The corners of one mark, for FillPolygon.
+    '!--------------------------------------------------------------------------------------------
+    Private Function getPointArry_0(ByVal x As Single, ByVal y As Single, ByVal size As Single) As PointF()
+        ' A diamond whose left corner is (x, y), size px from its centre to each corner.
+        Return New PointF() {New PointF(x, y), New PointF(x + size, y - size), New PointF(x + 2 * size, y), New PointF(x + size, y + size)}
+    End Function
+
+    Private Function getPointArry2(ByVal x As Single, ByVal y As Single) As PointF()
+        ' The same diamond centred on (x, y), half-size PointSize2: the SYS average legend mark.
+        Return getPointArry_0(x - PointSize2, y, PointSize2)
+    End Function
+
+    Private Function getPointArry(ByVal x As Single, ByVal y As Single, ByVal shift As Single) As PointF()
+        ' A diamond centred on (x + shift, y), half-size PointSize; with PointSize 0 it is empty.
+        Return getPointArry_0(x + shift - PointSize, y, PointSize)
+    End Function
+
+    Private Function getPointArry_right(ByVal x As Single, ByVal y As Single, ByVal shift As Single) As PointF()
+        ' The right half of the flat cap at a whisker's end.
+        Return New PointF() {New PointF(x + shift, y - 2), New PointF(x + shift + PointSize2, y), New PointF(x + shift, y + 2)}
+    End Function
+
+    Private Function getPointArry_left(ByVal x As Single, ByVal y As Single, ByVal shift As Single) As PointF()
+        ' The left half of the cap, the mirror of getPointArry_right.
+        Return New PointF() {New PointF(x + shift, y - 2), New PointF(x + shift - PointSize2, y), New PointF(x + shift, y + 2)}
+    End Function
+
+    Private Function getPointArry_3(ByVal x As Single, ByVal y As Single, ByVal size As Single) As PointF()
+        ' A triangle centred on (x, y), pointing up: the diastolic mark.
+        Return New PointF() {New PointF(x, y - size), New PointF(x - size, y + size), New PointF(x + size, y + size)}
+    End Function
 
     Private Sub BP_ScatterAVGChart_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 

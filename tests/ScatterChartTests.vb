@@ -1,0 +1,159 @@
+' BP_ScatterAVGChart: with three columns of 110 px they are centred at x 105, 215 and 325, and
+' the average marks of column 0 start at Xb = 101; with one column the centre is 215, Xb 211.
+Public Class ScatterChartTests
+    Private Shared Function NewChart(ByVal mode As Integer, ParamArray ByVal columns() As String) As BP_ScatterAVGChart
+        Dim chart As New BP_ScatterAVGChart With {.Size = New Size(400, 300), .Draw_normal_AVG_type = mode}
+        Assert.True(chart.initializeGraphSheet())
+        ' The readings' columns are the chart's columns in every mode.
+        For Each column In columns
+            chart.AddPoint(column, "d" & column, 120, 60)
+        Next
+        Return chart
+    End Function
+
+    ' Mode 1, readings in A, B and C (B's systolic above the scale), averages in A and B.
+    Private Shared Function ReadingsChart(ByVal legend As Boolean) As BP_ScatterAVGChart
+        Dim chart As New BP_ScatterAVGChart With {.Size = New Size(400, 300), .ShowLegend = legend}
+        Assert.True(chart.initializeGraphSheet())
+        chart.AddPoint("A", "d1", 120, 60)
+        chart.AddPoint("B", "d2", 320, 60)
+        chart.AddPoint("C", "d3", 120, 60)
+        chart.AddAVGPoint(150, 90)
+        chart.AddAVGPoint(150, 90)
+        chart.AddAVGPoint(0, 0)
+        Assert.True(chart.DrawGraph())
+        Return chart
+    End Function
+
+    <Fact>
+    Public Sub PaintShowsPlaceholderUntilInitialized()
+        Dim chart As New BP_ScatterAVGChart With {.Size = New Size(400, 300)}
+        Paint(chart)
+        Assert.Contains("Not Initialized", chart.Controls("lblDesc").Text)
+        chart.initializeGraphSheet()
+        Paint(chart)
+        Assert.NotNull(CType(chart.Controls("PictureMain"), PictureBox).Image)
+    End Sub
+
+    <Fact>
+    Public Sub Mode1DrawsReadingsAveragesAndLegend()
+        ' The legend takes 60 more px at the bottom: DBoundary 110.
+        Using bmp = Drawn(ReadingsChart(True).saveGraph())
+            AssertPixel(Color.Blue, bmp, 106, Y(120, , 110) + 1)   ' systolic dot
+            AssertPixel(Color.Green, bmp, 105, Y(60, , 110) + 2)   ' diastolic triangle
+            AssertPixel(Color.Blue, bmp, 216, 22)                  ' 320 drawn at the top
+            AssertPixel(Color.Red, bmp, 105, Y(150, , 110))        ' systolic average diamond
+            AssertPixel(Color.Indigo, bmp, 105, Y(90, , 110))      ' diastolic average square
+            AssertPixel(Color.Red, bmp, 150, Y(150, , 110))        ' line from A to B
+            AssertPixel(Color.LightYellow, bmp, 325, Y(150, , 110)) ' C has no average
+            AssertPixel(Color.Blue, bmp, 54, 256)                  ' legend marks
+            AssertPixel(Color.Green, bmp, 54, 280)
+            AssertPixel(Color.Red, bmp, 210, 256)
+            AssertPixel(Color.Indigo, bmp, 211, 279)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Mode2DrawsWhiskersBesideTheCentre()
+        Dim chart = NewChart(2, "A")
+        chart.AddAVGPoint(120, 60)
+        chart.Add_Max_Min_SYS_Point(180, 90)
+        chart.Add_Max_Min_DIA_Point(90, 30)
+        Assert.True(chart.DrawGraph())
+        Using bmp = Drawn(chart.saveGraph())
+            ' Systolic at Xb - 10 = 201, diastolic at Xb + 10 = 221; caps reach 4 px either side.
+            AssertPixel(Color.Red, bmp, 199, Y(180))
+            AssertPixel(Color.Red, bmp, 201, Y(150))
+            AssertPixel(Color.Blue, bmp, 201, Y(120))
+            AssertPixel(Color.Green, bmp, 201, Y(105))
+            AssertPixel(Color.Green, bmp, 203, Y(90))
+            AssertPixel(Color.Red, bmp, 223, Y(90))
+            AssertPixel(Color.Red, bmp, 221, Y(75))
+            AssertPixel(Color.Blue, bmp, 221, Y(60))
+            AssertPixel(Color.Green, bmp, 221, Y(45))
+            AssertPixel(Color.Green, bmp, 219, Y(30))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Mode3DrawsHeartRatesAndTheirAverageLine()
+        Dim chart = NewChart(3, "A", "B", "C")
+        For Each column In {"A", "B", "C"}
+            chart.AddPoint_HeartBeat(column, "h" & column, 60)
+        Next
+        chart.Add_HeartBeatPoint_AVG_Point(90)
+        chart.Add_HeartBeatPoint_AVG_Point(90)
+        chart.Add_HeartBeatPoint_AVG_Point(0)
+        Assert.True(chart.DrawGraph())
+        Using bmp = Drawn(chart.saveGraph())
+            AssertPixel(Color.LightSeaGreen, bmp, 106, Y(60) + 1)
+            AssertPixel(Color.LightYellow, bmp, 106, Y(120) + 1)    ' blood pressure is not drawn
+            AssertPixel(Color.DarkBlue, bmp, 103, Y(90) - 2)        ' the X mark
+            AssertPixel(Color.DarkBlue, bmp, 107, Y(90) - 2)
+            AssertPixel(Color.DarkBlue, bmp, 150, Y(90))            ' line from A to B
+            AssertPixel(Color.LightYellow, bmp, 250, Y(90))         ' none from B to C
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Mode4DrawsHeartRateWhiskers()
+        Dim chart = NewChart(4, "A")
+        chart.Add_HeartBeatPoint_AVG_Point(90)
+        chart.Add_HeartBeatPoint_Max_Point(120)
+        chart.Add_HeartBeatPoint_Min_Point(60)
+        Assert.True(chart.DrawGraph())
+        Using bmp = Drawn(chart.saveGraph())
+            AssertPixel(Color.Red, bmp, 213, Y(120))
+            AssertPixel(Color.Red, bmp, 211, Y(105))
+            AssertPixel(Color.Blue, bmp, 211, Y(90))
+            AssertPixel(Color.Green, bmp, 211, Y(75))
+            AssertPixel(Color.Green, bmp, 209, Y(60))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HoveringShowsReadingInBlackAndAverageInRed()
+        Dim chart = ReadingsChart(False)
+        Dim label = Hover(chart, 105, Y(120))
+        Assert.Equal("d1 120", label.Text)
+        Assert.Equal(Color.Black, label.ForeColor)
+        Hover(chart, 105, Y(150))
+        Assert.Equal("150", label.Text)
+        Assert.Equal(Color.Red, label.ForeColor)
+    End Sub
+
+    <Fact>
+    Public Sub ClearDataEmptiesTheChart()
+        Dim chart = ReadingsChart(False)
+        Assert.True(chart.clearData())
+        Using bmp = Drawn(chart.saveGraph())
+            AssertPixel(Color.LightGreen, bmp, 106, Y(120) + 1)
+        End Using
+        chart.AddPoint("D", "d4", 120, 60)
+        Assert.True(chart.DrawGraph())
+        Using bmp = Drawn(chart.saveGraph())
+            AssertPixel(Color.Blue, bmp, 216, Y(120) + 1)
+            AssertPixel(Color.LightYellow, bmp, 106, Y(120) + 1)
+            AssertPixel(Color.LightYellow, bmp, 105, Y(150))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MaxYIsFixedOrTheNextLeadingDigit()
+        Dim chart As New BP_ScatterAVGChart With {.MaxyDivInteger = 2}
+        Assert.Equal(150, chart.MaxY(137))
+        chart.IfFixMaxY = False
+        Assert.Equal(200, chart.MaxY(137))
+        Assert.Equal(100, chart.MaxY(95))
+    End Sub
+
+    <Fact>
+    Public Sub Mode2NeedsMaxAndMinForEveryAverage()
+        Dim chart = NewChart(2, "A", "B")
+        chart.AddAVGPoint(120, 60)
+        chart.AddAVGPoint(120, 60)
+        chart.Add_Max_Min_SYS_Point(180, 90)
+        chart.Add_Max_Min_DIA_Point(90, 30)
+        Assert.False(chart.DrawGraph())
+    End Sub
+End Class

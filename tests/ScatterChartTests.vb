@@ -40,15 +40,15 @@ Public Class ScatterChartTests
         ' The legend takes 60 more px at the bottom: DBoundary 110.
         Using bmp = Drawn(ReadingsChart(True).saveGraph())
             AssertPixel(Color.Blue, bmp, 106, Y(120, , 110) + 1)   ' systolic dot
-            AssertPixel(Color.Green, bmp, 105, Y(60, , 110) + 2)   ' diastolic triangle
+            AssertPixel(Color.Green, bmp, 102, Y(60, , 110) + 3)   ' diastolic triangle
             AssertPixel(Color.Blue, bmp, 216, 22)                  ' 320 drawn at the top
             AssertPixel(Color.Red, bmp, 105, Y(150, , 110))        ' systolic average diamond
             AssertPixel(Color.Indigo, bmp, 105, Y(90, , 110))      ' diastolic average square
             AssertPixel(Color.Red, bmp, 150, Y(150, , 110))        ' line from A to B
             AssertPixel(Color.LightYellow, bmp, 325, Y(150, , 110)) ' C has no average
             AssertPixel(Color.Blue, bmp, 54, 256)                  ' legend marks
-            AssertPixel(Color.Green, bmp, 54, 280)
-            AssertPixel(Color.Red, bmp, 210, 256)
+            AssertPixel(Color.Green, bmp, 51, 281)
+            AssertPixel(Color.Red, bmp, 207, 256)
             AssertPixel(Color.Indigo, bmp, 211, 279)
         End Using
     End Sub

@@ -23,6 +23,15 @@ Friend Module ChartTestHelpers
         End Using
     End Sub
 
+    ' Painting shows the "Not Initialized" text until initialize has run, then the chart's bitmap.
+    Sub AssertPlaceholderUntil(ByVal chart As UserControl, ByVal initialize As Func(Of Boolean))
+        Paint(chart)
+        Assert.Contains("Not Initialized", chart.Controls("lblDesc").Text)
+        initialize()
+        Paint(chart)
+        Assert.NotNull(CType(chart.Controls("PictureMain"), PictureBox).Image)
+    End Sub
+
     ' Moves the mouse over PictureMain and returns the hover label.
     Function Hover(ByVal chart As UserControl, ByVal x As Integer, ByVal row As Integer) As Label
         Invoke(chart.Controls("PictureMain"), "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, x, row, 0))

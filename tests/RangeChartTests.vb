@@ -14,11 +14,7 @@ Public Class RangeChartTests
     <Fact>
     Public Sub PaintShowsPlaceholderUntilInitialized()
         Dim chart As New BP_RangeAVGChart With {.Size = New Size(400, 300)}
-        Paint(chart)
-        Assert.Contains("Not Initialized", chart.Controls("lblDesc").Text)
-        chart.initializeChart()
-        Paint(chart)
-        Assert.NotNull(CType(chart.Controls("PictureMain"), PictureBox).Image)
+        AssertPlaceholderUntil(chart, AddressOf chart.initializeChart)
     End Sub
 
     <Fact>

@@ -28,11 +28,7 @@ Public Class ScatterChartTests
     <Fact>
     Public Sub PaintShowsPlaceholderUntilInitialized()
         Dim chart As New BP_ScatterAVGChart With {.Size = New Size(400, 300)}
-        Paint(chart)
-        Assert.Contains("Not Initialized", chart.Controls("lblDesc").Text)
-        chart.initializeGraphSheet()
-        Paint(chart)
-        Assert.NotNull(CType(chart.Controls("PictureMain"), PictureBox).Image)
+        AssertPlaceholderUntil(chart, AddressOf chart.initializeGraphSheet)
     End Sub
 
     <Fact>

@@ -119,6 +119,8 @@ Public Class BP_RangeAVGChart
     End Function
     Public Function DrawGraph() As Boolean
         Try
+            ' The title's room is taken from the starting margin on each call.
+            UBoundary = 20
             PictureMain.BackColor = PicColor
             oSolidBrush.Color = PicColor
             oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, PictureMain.Height)
@@ -127,7 +129,6 @@ Public Class BP_RangeAVGChart
             If ShowTitle Then
                 oSolidBrush.Color = TitleBackColor
                 oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, TitleHeight)
-                ' UBoundary is a field, so the added title height stays in it after this call.
                 UBoundary = UBoundary + TitleHeight
                 oSolidBrush.Color = TitleFontColor
                 Dim drawFont As New System.Drawing.Font("Arial", TitleFontSize, System.Drawing.FontStyle.Bold)

@@ -319,6 +319,8 @@ Public Class BP_ScatterAVGChart
         ' bands, overlap, grid, points, averages, and finally the frame, so that each layer covers
         ' the one before it.
         Try
+            ' The title's and the legend's room is taken from the starting margins on each call.
+            UBoundary = 20 : DBoundary = 50
             PictureMain.BackColor = PicColor
 
             ' Draw final graph
@@ -328,8 +330,6 @@ Public Class BP_ScatterAVGChart
             If ShowTitle Then
                 oSolidBrush.Color = TitleBackColor
                 oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, Me.TitleHeight)
-                ' UBoundary keeps this increase after the call returns, so every later DrawGraph
-                ' with ShowTitle moves the plot down by another TitleHeight.
                 UBoundary += TitleHeight
 
                 oSolidBrush.Color = TitleFontColor
@@ -344,8 +344,7 @@ Public Class BP_ScatterAVGChart
             End If
 
             If ShowLegend Then
-                ' DBoundary keeps this increase too, reserving 60 px at the bottom for the legend
-                ' on every call that shows it.
+                ' Reserves 60 px at the bottom for the legend.
                 DBoundary += 60
                 Dim LegendY As Short = 48
                 oPen.Color = Color.Black
@@ -441,8 +440,9 @@ Public Class BP_ScatterAVGChart
             DrawOverTarget()
 
             oSolidBrush.Color = LabelColor
-            ' YUnitLabel must be nonzero, because a Step of zero never ends this loop.
-            For YCount As Short = 0 To Yscale_Max Step YUnitLabel
+            ' A fixed scale divides the step by MaxyDivInteger too; it must be nonzero, because a
+            ' Step of zero never ends this loop.
+            For YCount As Short = 0 To Yscale_Max Step If(IfFixMaxY, CUShort(YUnitLabel / MaxyDivInteger), YUnitLabel)
 
                 If YGrid = True Then
                     oPen.Color = GridColor
@@ -570,12 +570,8 @@ Public Class BP_ScatterAVGChart
                     End If
                     If PI < SysAVGPoint.Count - 1 Then
                         If SysAVGPoint(PI) > 0 AndAlso SysAVGPoint(PI + 1) > 0 Then
-                            ' This writes the clamped value back into SysAVGPoint, so the next
-                            ' column's marker and hover text show Yscale_Max instead of the value
-                            ' that was added.
-                            If SysAVGPoint(PI) > Yscale_Max Then SysAVGPoint(PI) = Yscale_Max
-                            If SysAVGPoint(PI + 1) > Yscale_Max Then SysAVGPoint(PI + 1) = Yscale_Max
-                            oG.DrawLine(oPen, Xb + PointSize2, YAxisPoint(SysAVGPoint(PI)), Xb + XPoint, YAxisPoint(SysAVGPoint(PI + 1)))
+                            ' Only the line is clamped to the top of the scale; the list keeps the value.
+                            oG.DrawLine(oPen, Xb + PointSize2, YAxisPoint(Math.Min(SysAVGPoint(PI), Yscale_Max)), Xb + XPoint, YAxisPoint(Math.Min(SysAVGPoint(PI + 1), Yscale_Max)))
                         End If
                     End If
 
@@ -591,11 +587,7 @@ Public Class BP_ScatterAVGChart
                     ' of the line.
                     If PI < DiaAVGPoint.Count - 1 Then
                         If DiaAVGPoint(PI) > 0 AndAlso DiaAVGPoint(PI + 1) > 0 Then
-                            ' Same write-back as the systolic line: a clamped entry stays at
-                            ' Yscale_Max for the rest of this call and for later calls.
-                            If DiaAVGPoint(PI) > Yscale_Max Then DiaAVGPoint(PI) = Yscale_Max
-                            If DiaAVGPoint(PI + 1) > Yscale_Max Then DiaAVGPoint(PI + 1) = Yscale_Max
-                            oG.DrawLine(oPen, Xb + PointSize2, YAxisPoint(DiaAVGPoint(PI)), Xb + XPoint, YAxisPoint(DiaAVGPoint(PI + 1)))
+                            oG.DrawLine(oPen, Xb + PointSize2, YAxisPoint(Math.Min(DiaAVGPoint(PI), Yscale_Max)), Xb + XPoint, YAxisPoint(Math.Min(DiaAVGPoint(PI + 1), Yscale_Max)))
                         End If
                     End If
 
@@ -921,9 +913,6 @@ Public Class BP_ScatterAVGChart
             ' The fixed scale is 300 divided by MaxyDivInteger and rounded. For example a divisor
             ' of 2 gives 150; the incoming y is ignored.
             MaxY = CUShort(300.0F / MaxyDivInteger)
-            ' YUnitLabel is divided in place, so each DrawGraph call divides it again. With
-            ' MaxyDivInteger 2 the step goes 20, then 10, then 5.
-            YUnitLabel = CUShort(YUnitLabel / MaxyDivInteger)
         ElseIf IfFixMaxY = False Then
             Dim y1 As UInt16 = CUShort(Math.Round(y))
             Dim y2 As UInt16 = CInt(Mid(y1.ToString, 1, 1))

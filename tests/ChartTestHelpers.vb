@@ -4,9 +4,9 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Friend Module ChartTestHelpers
-    ' The pixel row of value v: 300 - DBoundary at 0, 20 at the top of the scale.
-    Function Y(ByVal v As Single, Optional ByVal scale As Single = 300, Optional ByVal dBoundary As Single = 50) As Integer
-        Return CInt(300 - dBoundary - v * (280 - dBoundary) / scale)
+    ' The pixel row of value v: 300 - DBoundary at 0, UBoundary at the top of the scale.
+    Function Y(ByVal v As Single, Optional ByVal scale As Single = 300, Optional ByVal dBoundary As Single = 50, Optional ByVal uBoundary As Single = 20) As Integer
+        Return CInt(300 - dBoundary - v * (300 - uBoundary - dBoundary) / scale)
     End Function
 
     Function Drawn(ByVal bytes As Byte()) As Bitmap

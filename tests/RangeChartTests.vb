@@ -1,8 +1,8 @@
 ' BP_RangeAVGChart: three columns of 110 px, centred at x 105, 215 and 325.
 Public Class RangeChartTests
     ' Systolic 90..140 and diastolic 60..100 bands; Mon and Tue have readings, Wed has none.
-    Private Shared Function WeekChart() As BP_RangeAVGChart
-        Dim chart As New BP_RangeAVGChart With {.Size = New Size(400, 300), .Sys_UTarget = 140, .Sys_LTarget = 90, .Dia_UTarget = 100, .Dia_LTarget = 60}
+    Private Shared Function WeekChart(Optional ByVal title As Boolean = False) As BP_RangeAVGChart
+        Dim chart As New BP_RangeAVGChart With {.Size = New Size(400, 300), .Sys_UTarget = 140, .Sys_LTarget = 90, .Dia_UTarget = 100, .Dia_LTarget = 60, .ShowTitle = title}
         Assert.True(chart.initializeChart())
         chart.AddPoint("Mon", 150, 90, 120, 60, 30, 45)
         chart.AddPoint("Tue", 150, 90, 120, 60, 30, 45)
@@ -41,16 +41,18 @@ Public Class RangeChartTests
 
     <Fact>
     Public Sub ClearDataEmptiesTheChart()
-        Dim chart = WeekChart()
+        ' The 20 px title puts the top of the plot at 40, on every DrawGraph.
+        Dim chart = WeekChart(True)
         Assert.True(chart.clearData())
         Using bmp = Drawn(chart.saveGraph())
-            AssertPixel(Color.LightGreen, bmp, 101, Y(130))
+            AssertPixel(Color.LightGreen, bmp, 101, Y(130, , , 40))
         End Using
         chart.AddPoint("Thu", 150, 90, 120, 60, 30, 45)
         Assert.True(chart.DrawGraph())
         Using bmp = Drawn(chart.saveGraph())
-            AssertPixel(Color.Blue, bmp, 211, Y(130))
-            AssertPixel(Color.Yellow, bmp, 101, Y(130))
+            AssertPixel(Color.Blue, bmp, 211, Y(130, , , 40))
+            AssertPixel(Color.Yellow, bmp, 101, Y(130, , , 40))
+            AssertPixel(Color.LightYellow, bmp, 60, 42)
         End Using
     End Sub
 

@@ -120,18 +120,38 @@ Public Class ScatterChartTests
 
     <Fact>
     Public Sub ClearDataEmptiesTheChart()
-        Dim chart = ReadingsChart(False)
+        ' The legend's 60 px are taken once: DBoundary stays 110 on every DrawGraph.
+        Dim chart = ReadingsChart(True)
         Assert.True(chart.clearData())
         Using bmp = Drawn(chart.saveGraph())
-            AssertPixel(Color.LightGreen, bmp, 106, Y(120) + 1)
+            AssertPixel(Color.LightGreen, bmp, 106, Y(120, , 110) + 1)
         End Using
         chart.AddPoint("D", "d4", 120, 60)
         Assert.True(chart.DrawGraph())
         Using bmp = Drawn(chart.saveGraph())
-            AssertPixel(Color.Blue, bmp, 216, Y(120) + 1)
-            AssertPixel(Color.LightYellow, bmp, 106, Y(120) + 1)
-            AssertPixel(Color.LightYellow, bmp, 105, Y(150))
+            AssertPixel(Color.Blue, bmp, 216, Y(120, , 110) + 1)
+            AssertPixel(Color.LightYellow, bmp, 106, Y(120, , 110) + 1)
+            AssertPixel(Color.LightYellow, bmp, 105, Y(150, , 110))
+            AssertPixel(Color.LightYellow, bmp, 60, Y(0, , 110) - 2)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub FixedScaleRedrawKeepsLabelStepAndAveragesAboveIt()
+        ' Scale 150: labels every 10 on each call; A and B's averages are above it.
+        Dim chart = NewChart(1, "A", "B", "C")
+        chart.MaxyDivInteger = 2
+        For Each average In {160, 170, 140}
+            chart.AddAVGPoint(average, 60)
+        Next
+        Assert.True(chart.DrawGraph())
+        Assert.True(chart.DrawGraph())
+        Using bmp = Drawn(chart.saveGraph())
+            AssertPixel(Color.Peru, bmp, 60, Y(140, 150))
+            AssertPixel(Color.LightYellow, bmp, 60, Y(145, 150))
+            AssertPixel(Color.Red, bmp, 212, Y(150, 150) + 3)     ' B is a square, not a diamond
+        End Using
+        Assert.Equal("170", Hover(chart, 215, Y(150, 150)).Text)
     End Sub
 
     <Fact>

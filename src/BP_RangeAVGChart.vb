@@ -3,6 +3,7 @@
 Public Class BP_RangeAVGChart
     Private Xscale_Max As UShort = 3 'Xamount of point data
     Private Yscale_Max As UShort = 0 'Y max
+    Private YData_Max As UShort = 0 'The largest maximum added; DrawGraph rounds it into Yscale_Max.
     Public XGrid As Boolean = True
     Public YGrid As Boolean = True
     Public YUnitLabel As UShort = 20
@@ -77,7 +78,7 @@ Public Class BP_RangeAVGChart
     End Structure
 
     ''' <summary>
-    ''' Maps each bar pixel to its hover text; only clearData empties it.
+    ''' Maps each bar pixel to its hover text; clearData and each DrawGraph empty it.
     ''' </summary>
     Private HPoint As New Hashtable
     Private PDataList As New List(Of PointData)
@@ -86,6 +87,7 @@ Public Class BP_RangeAVGChart
 
     Public Function clearData() As Boolean
         Yscale_Max = 0
+        YData_Max = 0
         HPoint.Clear()
         PDataList.Clear()
         oG.Clear(PicColor)
@@ -98,6 +100,8 @@ Public Class BP_RangeAVGChart
         Try
             ' The bitmap takes the control size at this call; later resizes or fontSize changes
             ' need another call. clearData and DrawGraph use oG, so this must run first.
+            ' The drawing tools of an earlier call are released; its bitmap may still be shown.
+            If IfInitializedSheet Then oG.Dispose() : oPen.Dispose() : oFont.Dispose() : oSolidBrush.Dispose()
             oGraph = New Bitmap(Me.Width, Me.Height, Imaging.PixelFormat.Format32bppArgb)
             oG = Graphics.FromImage(oGraph)
             oPen = New Pen(Color.Black)
@@ -121,6 +125,7 @@ Public Class BP_RangeAVGChart
         Try
             ' The title's room is taken from the starting margin on each call.
             UBoundary = 20
+            HPoint.Clear()
             PictureMain.BackColor = PicColor
             oSolidBrush.Color = PicColor
             oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, PictureMain.Height)
@@ -137,6 +142,7 @@ Public Class BP_RangeAVGChart
                 Dim YPos As Single = oG.MeasureString(Title, drawFont).Height
                 YPos = TitleHeight / 2 - YPos / 2
                 oG.DrawString(Title, drawFont, oSolidBrush, XPos, YPos)
+                drawFont.Dispose()
             End If
 
             If ShowBorder Then
@@ -164,12 +170,14 @@ Public Class BP_RangeAVGChart
             Dim formatLabelY As New System.Drawing.StringFormat
             formatLabelY.FormatFlags = Drawing.StringFormatFlags.DirectionVertical
             oG.DrawString(YLabel, TitleFont, oSolidBrush, 3, YPosShift, formatLabelY)
+            TitleFont.Dispose()
+            formatLabelY.Dispose()
 
 
             ' One column per added point; the grid below draws Count + 1 vertical lines at column
             ' edges.
             Xscale_Max = PDataList.Count
-            Yscale_Max = MaxY(Yscale_Max)
+            Yscale_Max = MaxY(YData_Max)
 
             XPoint = (PictureMain.Width - (LBoundary + RBoundary)) / Xscale_Max
             YPoint = (PictureMain.Height - (UBoundary + DBoundary)) / Yscale_Max
@@ -359,13 +367,13 @@ Public Class BP_RangeAVGChart
     Public Function AddPoint(ByVal MXLabel As String, ByVal MSysMax As Single, ByVal MSysMin As Single, ByVal MSysAVG As Single, ByVal MDiaMax As Single, ByVal MDiaMin As Single, ByVal MDiaAVG As Single) As Boolean
         Try
 
-            ' Yscale_Max tracks the largest maximum seen and is only used when IfFixMaxY is False.
+            ' YData_Max tracks the largest maximum seen and is only used when IfFixMaxY is False.
             ' A value too large for UShort throws, the point is not added and the result is False.
-            If MSysMax > Yscale_Max Then
-                Yscale_Max = MSysMax
+            If MSysMax > YData_Max Then
+                YData_Max = MSysMax
             End If
-            If MDiaMax > Yscale_Max Then
-                Yscale_Max = MDiaMax
+            If MDiaMax > YData_Max Then
+                YData_Max = MDiaMax
             End If
 
             Dim MPoint As PointData

@@ -4,6 +4,8 @@ Public Class BP_ScatterAVGChart
     Inherits System.Windows.Forms.UserControl
 
     Dim Xscale_Max As UInt16 = 3, Yscale_Max As UInt16 = 0
+    ' The largest reading added; DrawGraph rounds it into Yscale_Max.
+    Dim YData_Max As UInt16 = 0
     ''' <summary>
     ''' XPoint is pixels per column and YPoint is pixels per value unit, both set in DrawGraph.
     ''' </summary>
@@ -65,7 +67,7 @@ Public Class BP_ScatterAVGChart
     Private DrawPoint As New Dictionary(Of String, List(Of PointData))
     Private DrawPoint_HeartBeat As New Dictionary(Of String, List(Of HeartBeatPointData))
     ''' <summary>
-    ''' Maps a pixel Point to the hover text of a reading.
+    ''' Maps a pixel Point to the hover text of a reading; each DrawGraph fills it anew.
     ''' </summary>
     Private HPoint As New Hashtable
 
@@ -104,7 +106,8 @@ Public Class BP_ScatterAVGChart
     Public Function clearData() As Boolean
         ' Init
         Yscale_Max = 0
-        ' Resetting Yscale_Max lets the non-fixed scale be recomputed from new points.
+        YData_Max = 0
+        ' Resetting YData_Max lets the non-fixed scale be recomputed from new points.
         DrawPoint.Clear()
         HPoint.Clear()
         SysAVGPoint.Clear()
@@ -141,6 +144,8 @@ Public Class BP_ScatterAVGChart
 
     Try
 
+            ' The drawing tools of an earlier call are released; its bitmap may still be shown.
+            If IfInitializedSheet Then oG.Dispose() : oPen.Dispose() : oFont.Dispose() : oSolidBrush.Dispose() : oSolidBrush_AVG.Dispose() : oSolidBrush_Max.Dispose() : oSolidBrush_Min.Dispose()
             ' The bitmap keeps the control's size at this call. Resizing the control later leaves
             ' it unchanged, and a zero size throws, which returns False.
             oGraph = New Bitmap(Me.Width, Me.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
@@ -221,10 +226,10 @@ Public Class BP_ScatterAVGChart
 
             ' Diastolic is compared only when systolic did not raise the maximum. CUShort rounds
             ' the value and throws above 65535, which returns False before the point is stored.
-            If Yscale_Max < SysValue Then
-                Yscale_Max = CUShort(SysValue)
-            ElseIf Yscale_Max < DiaValue Then
-                Yscale_Max = CUShort(DiaValue)
+            If YData_Max < SysValue Then
+                YData_Max = CUShort(SysValue)
+            ElseIf YData_Max < DiaValue Then
+                YData_Max = CUShort(DiaValue)
             End If
             ' Readings with the same XData share one column and keep the order in which they were
             ' added.
@@ -321,6 +326,7 @@ Public Class BP_ScatterAVGChart
         Try
             ' The title's and the legend's room is taken from the starting margins on each call.
             UBoundary = 20 : DBoundary = 50
+            HPoint.Clear() : HPoint_AVG.Clear()
             PictureMain.BackColor = PicColor
 
             ' Draw final graph
@@ -341,6 +347,7 @@ Public Class BP_ScatterAVGChart
                 ty = oG.MeasureString(Title, tfont).Height
                 ty = TitleHeight / 2 - ty / 2
                 oG.DrawString(Title, tfont, oSolidBrush, tx, ty)
+                tfont.Dispose()
             End If
 
             If ShowLegend Then
@@ -372,6 +379,7 @@ Public Class BP_ScatterAVGChart
                 oG.FillRectangle(oSolidBrush, LBoundary + 157, PictureMain.Height - LegendY + 23, PointSize2 * 2, PointSize2 * 2)
                 oSolidBrush.Color = Color.Black
                 oG.DrawString(DiaAVGLegend, LegendFont, oSolidBrush, LBoundary + 168, PictureMain.Height - LegendY + 18)
+                LegendFont.Dispose()
 
             End If
             If ShowBorder Then
@@ -402,13 +410,16 @@ Public Class BP_ScatterAVGChart
             Dim xString As New System.Drawing.StringFormat
             xString.FormatFlags = StringFormatFlags.DirectionVertical
             oG.DrawString(YLabel, xname_font, oSolidBrush, 3, yname_height, xString)
+            xname_font.Dispose()
+            xString.Dispose()
 
 
-            Xscale_Max = DrawPoint.Count
+            ' The heart-rate modes also count the AddPoint_HeartBeat columns.
+            Xscale_Max = If(Draw_normal_AVG_type > 2, Math.Max(DrawPoint.Count, DrawPoint_HeartBeat.Count), DrawPoint.Count)
 
-            ' The rounded maximum is stored back. In the non-fixed mode a second DrawGraph call
-            ' rounds again, for example 137 to 200 and then 200 to 300, until clearData resets it.
-            Yscale_Max = MaxY(Yscale_Max)
+            ' The largest reading is rounded on each call, for example 137 to 200, so a second
+            ' DrawGraph call keeps the scale.
+            Yscale_Max = MaxY(YData_Max)
             ' Pixels per category column. For example Width 400 with LBoundary 50 and RBoundary 20
             ' leaves 330 px; with 3 keys that is 110 px per column.
             XPoint = (PictureMain.Width - (LBoundary + RBoundary)) / Xscale_Max
@@ -748,8 +759,8 @@ Public Class BP_ScatterAVGChart
 
                 Dim DrawXLabel_HeartBeat As Dictionary(Of String, List(Of HeartBeatPointData)).KeyCollection = DrawPoint_HeartBeat.Keys
                 XCount2 = 1
-                ' Column width still comes from DrawPoint.Count, so heart-rate columns line up
-                ' only when DrawPoint holds the same number of keys as DrawPoint_HeartBeat.
+                ' Heart-rate columns line up with the readings' columns when both use the same
+                ' keys in the same order.
                 For Each hbtext As String In DrawXLabel_HeartBeat
                     oSolidBrush.Color = LabelColor
                     label = oG.MeasureString(hbtext, oFont).Width
@@ -853,7 +864,7 @@ Public Class BP_ScatterAVGChart
 
                         oG.FillPolygon(oSolidBrush, getPointArry(xPIT, YAxisPoint(HeartBeat_AVG_Point(PI)), 0))
 
-                        AddAVGHashTable(xPIT, YAxisPoint(HeartBeat_AVG_Point(PI)), HeartBeat_AVG_Point(PI).ToString)
+                        AddAVGHashTable(xPIT - PointSize2, YAxisPoint(HeartBeat_AVG_Point(PI)) - PointSize2, HeartBeat_AVG_Point(PI).ToString)
 
                         oG.DrawString(Math.Round(HeartBeat_AVG_Point(PI)), oFont, oSolidBrush_AVG, xPIT + PointSize2 * 5, YAxisPoint(HeartBeat_AVG_Point(PI) + (PointSize2 * 2)))
 
@@ -1067,8 +1078,8 @@ Public Class BP_ScatterAVGChart
 
             ' Heart rates raise the same shared maximum as blood pressure, so in the non-fixed
             ' mode they can widen the scale. A value above 65535 throws and is not stored.
-            If Yscale_Max < HeartBeatValue Then
-                Yscale_Max = CUShort(HeartBeatValue)
+            If YData_Max < HeartBeatValue Then
+                YData_Max = CUShort(HeartBeatValue)
 
             End If
             If DrawPoint_HeartBeat.ContainsKey(XData) Then

@@ -56,6 +56,7 @@ Public Class RangeChartTests
         End Using
     End Sub
 
+    ' A redraw after a new point keeps the scale at 200 and hovers only the bars drawn last.
     <Fact>
     Public Sub UnfixedScaleRoundsTheLargestMaximumUp()
         Dim chart As New BP_RangeAVGChart With {.Size = New Size(400, 300), .IfFixMaxY = False}
@@ -66,5 +67,12 @@ Public Class RangeChartTests
             AssertPixel(Color.Blue, bmp, 211, Y(185, 200))
             AssertPixel(Color.LightYellow, bmp, 211, Y(95, 200))
         End Using
+        chart.AddPoint("Tue", 150, 100, 120, 0, 0, 0)
+        Assert.True(chart.DrawGraph())
+        Using bmp = Drawn(chart.saveGraph())
+            AssertPixel(Color.Blue, bmp, 129, Y(185, 200))
+        End Using
+        Assert.False(Hover(chart, 212, Y(150, 200)).Visible)
+        Assert.Equal("Maximum:150" & vbCrLf & "Minimum:100" & vbCrLf & "Average:120", Hover(chart, 296, Y(120, 200)).Text)
     End Sub
 End Class

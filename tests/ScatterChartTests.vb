@@ -91,6 +91,17 @@ Public Class ScatterChartTests
         End Using
     End Sub
 
+    ' Heart-rate readings alone make the columns of modes 3 and 4.
+    <Fact>
+    Public Sub Mode3NeedsNoBloodPressureReadings()
+        Dim chart = NewChart(3)
+        chart.AddPoint_HeartBeat("A", "hA", 60)
+        Assert.True(chart.DrawGraph())
+        Using bmp = Drawn(chart.saveGraph())
+            AssertPixel(Color.LightSeaGreen, bmp, 216, Y(60) + 1)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Mode4DrawsHeartRateWhiskers()
         Dim chart = NewChart(4, "A")
@@ -152,6 +163,22 @@ Public Class ScatterChartTests
             AssertPixel(Color.Red, bmp, 212, Y(150, 150) + 3)     ' B is a square, not a diamond
         End Using
         Assert.Equal("170", Hover(chart, 215, Y(150, 150)).Text)
+    End Sub
+
+    ' Unfixed, 120 gives a scale of 200 that a redraw after a new column keeps; A's old place
+    ' no longer hovers.
+    <Fact>
+    Public Sub UnfixedRedrawKeepsTheScaleAndHoversTheNewPlaces()
+        Dim chart = NewChart(1, "A")
+        chart.IfFixMaxY = False
+        Assert.True(chart.DrawGraph())
+        chart.AddPoint("B", "dB", 120, 60)
+        Assert.True(chart.DrawGraph())
+        Using bmp = Drawn(chart.saveGraph())
+            AssertPixel(Color.Blue, bmp, 298, Y(120, 200) + 1)
+        End Using
+        Assert.False(Hover(chart, 215, Y(120, 200)).Visible)
+        Assert.Equal("dB 120", Hover(chart, 298, Y(120, 200)).Text)
     End Sub
 
     <Fact>

@@ -428,7 +428,8 @@ Public Class BP_ScatterAVGChart
             YPoint = (PictureMain.Height - (UBoundary + DBoundary)) / Yscale_Max
 
             ' Only the upper targets are clamped, so a band never extends above the top of the
-            ' plot.
+            ' plot; they are given back after the bands, so a larger scale shows them whole.
+            Dim SysUTarget As Single = Sys_UTarget, DiaUTarget As Single = Dia_UTarget
             If Sys_UTarget > Yscale_Max Then Sys_UTarget = Yscale_Max
             If Dia_UTarget > Yscale_Max Then Dia_UTarget = Yscale_Max
 
@@ -449,6 +450,7 @@ Public Class BP_ScatterAVGChart
                 oG.FillRectangle(oSolidBrush, LBoundary, YAxisPoint(Sys_UTarget), PictureMain.Width - (LBoundary + RBoundary), YAxisPoint(Sys_LTarget) - YAxisPoint(Sys_UTarget))
             End If
             DrawOverTarget()
+            Sys_UTarget = SysUTarget : Dia_UTarget = DiaUTarget
 
             oSolidBrush.Color = LabelColor
             ' A fixed scale divides the step by MaxyDivInteger too; it must be nonzero, because a

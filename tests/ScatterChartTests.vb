@@ -4,7 +4,7 @@ Public Class ScatterChartTests
     Private Shared Function NewChart(ByVal mode As Integer, ParamArray ByVal columns() As String) As BP_ScatterAVGChart
         Dim chart As New BP_ScatterAVGChart With {.Size = New Size(400, 300), .Draw_normal_AVG_type = mode}
         Assert.True(chart.initializeGraphSheet())
-        ' The readings' columns are the chart's columns in every mode.
+        ' One reading in each column, which makes the chart's columns.
         For Each column In columns
             chart.AddPoint(column, "d" & column, 120, 60)
         Next
@@ -179,6 +179,19 @@ Public Class ScatterChartTests
         End Using
         Assert.False(Hover(chart, 215, Y(120, 200)).Visible)
         Assert.Equal("dB 120", Hover(chart, 298, Y(120, 200)).Text)
+    End Sub
+
+    ' The upper target is cut to the scale only while drawing: a larger scale shows it whole.
+    <Fact>
+    Public Sub TargetAboveTheScaleIsKeptForALargerScale()
+        Dim chart = NewChart(1, "A")
+        chart.Sys_UTarget = 160 : chart.Sys_LTarget = 90 : chart.MaxyDivInteger = 2
+        Assert.True(chart.DrawGraph())
+        chart.MaxyDivInteger = 1
+        Assert.True(chart.DrawGraph())
+        Using bmp = Drawn(chart.saveGraph())
+            AssertPixel(Color.LightBlue, bmp, 60, Y(155))
+        End Using
     End Sub
 
     <Fact>

@@ -183,11 +183,11 @@ Public Class BP_ScatterAVGChart
     End Function
 
     '!--------------------------------------------------------------------------------------------
-    '! Function : CharBox_XY_Paint
+    '! Function : BP_ScatterAVGChart_Paint
     '! Abstract : Paint Event
     '! Input    : 
     '!--------------------------------------------------------------------------------------------
-    Private Sub CharBox_XY_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub BP_ScatterAVGChart_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 
         If Not IsNothing(oGraph) Then
             lblDesc.Visible = False

@@ -202,8 +202,7 @@ Public Class BP_ScatterAVGChart
             lblDesc.Width = Me.Width
             lblDesc.Height = Me.Height
 
-            ' Chr(13) + Chr(10) is a line break, so the two pairs leave a blank line.
-            lblDesc.Text = "BP_ScatterAVGChart Control - " + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "Not Initialized (or) No graph to display"
+            lblDesc.Text = "BP_ScatterAVGChart Control - " + vbCrLf + vbCrLf + "Not Initialized (or) No graph to display"
             lblDesc.TextAlign = ContentAlignment.MiddleCenter
             lblDesc.Visible = True
         End If

@@ -362,14 +362,14 @@ Public Class BP_ScatterAVGChart
                 oG.DrawString(SysLegend, LegendFont, oSolidBrush, LBoundary + 10, PictureMain.Height - LegendY - 4)
 
                 oSolidBrush.Color = Dia_PointColor
-                oG.FillPolygon(oSolidBrush, getPointArry_3(LBoundary + 4, PictureMain.Height - LegendY + 26, PointSize2))
+                oG.FillPolygon(oSolidBrush, getTriangleArray(LBoundary + 4, PictureMain.Height - LegendY + 26, PointSize2))
 
                 oSolidBrush.Color = Color.Black
                 oG.DrawString(DiaLegend, LegendFont, oSolidBrush, LBoundary + 10, PictureMain.Height - LegendY + 18)
 
                 oSolidBrush.Color = Sys_AVGPointColor
 
-                oG.FillPolygon(oSolidBrush, getPointArry2(LBoundary + 160, PictureMain.Height - LegendY + 4))
+                oG.FillPolygon(oSolidBrush, getAVGDiamondArray(LBoundary + 160, PictureMain.Height - LegendY + 4))
 
                 oSolidBrush.Color = Color.Black
                 oG.DrawString(SysAVGLegend, LegendFont, oSolidBrush, LBoundary + 168, PictureMain.Height - LegendY - 4)
@@ -535,10 +535,10 @@ Public Class BP_ScatterAVGChart
 
                                 Select Case DrawPoint(xxtext)(yCount - 1).DiaValue > Yscale_Max
                                     Case True
-                                        oG.FillPolygon(oSolidBrush, getPointArry_3(LBoundary + (dot * yCount + XPoint * (XCount2 - 1)), YAxisPoint(Yscale_Max), PointSize * 4))
+                                        oG.FillPolygon(oSolidBrush, getTriangleArray(LBoundary + (dot * yCount + XPoint * (XCount2 - 1)), YAxisPoint(Yscale_Max), PointSize * 4))
                                         AddHashTable(LBoundary + (dot * yCount + XPoint * (XCount2 - 1)) - PointSize, YAxisPoint(Yscale_Max) - PointSize, str)
                                     Case False
-                                        oG.FillPolygon(oSolidBrush, getPointArry_3(LBoundary + (dot * yCount + XPoint * (XCount2 - 1)), YAxisPoint(DrawPoint(xxtext)(yCount - 1).DiaValue), PointSize * 4))
+                                        oG.FillPolygon(oSolidBrush, getTriangleArray(LBoundary + (dot * yCount + XPoint * (XCount2 - 1)), YAxisPoint(DrawPoint(xxtext)(yCount - 1).DiaValue), PointSize * 4))
                                         AddHashTable(LBoundary + (dot * yCount + XPoint * (XCount2 - 1)) - PointSize, YAxisPoint(DrawPoint(xxtext)(yCount - 1).DiaValue) - PointSize, str)
                                 End Select
 
@@ -572,7 +572,7 @@ Public Class BP_ScatterAVGChart
                     If SysAVGPoint(PI) > 0 Then
                         Select Case SysAVGPoint(PI) > Yscale_Max
                             Case False
-                                oG.FillPolygon(oSolidBrush, getPointArry_0(Xb, YAxisPoint(SysAVGPoint(PI)), PointSize2))
+                                oG.FillPolygon(oSolidBrush, getDiamondArray(Xb, YAxisPoint(SysAVGPoint(PI)), PointSize2))
                                 AddAVGHashTable(Xb, YAxisPoint(SysAVGPoint(PI)) - PointSize2, SysAVGPoint(PI).ToString)
                             Case True
                                 oG.FillRectangle(oSolidBrush, Xb, YAxisPoint(Yscale_Max) - PointSize2, PointSize2 * 2, PointSize2 * 2)
@@ -635,11 +635,11 @@ Public Class BP_ScatterAVGChart
                         ' Draw Max Point
                         oSolidBrush.Color = Color.Red
 
-                        oG.FillPolygon(oSolidBrush, getPointArry(Xb, YAxisPoint(DiaMaxPoint(PI)), 10))
+                        oG.FillPolygon(oSolidBrush, getPointDiamondArray(Xb, YAxisPoint(DiaMaxPoint(PI)), 10))
                         oSolidBrush.Color = Color.Red
-                        oG.FillPolygon(oSolidBrush, getPointArry_right(Xb, YAxisPoint(DiaMaxPoint(PI)), 10))
+                        oG.FillPolygon(oSolidBrush, getCapArray_right(Xb, YAxisPoint(DiaMaxPoint(PI)), 10))
                         oSolidBrush.Color = Color.Red
-                        oG.FillPolygon(oSolidBrush, getPointArry_left(Xb, YAxisPoint(DiaMaxPoint(PI)), 10))
+                        oG.FillPolygon(oSolidBrush, getCapArray_left(Xb, YAxisPoint(DiaMaxPoint(PI)), 10))
                         oPen.Color = Color.Red
                         ' The pen keeps width 2 after this point, so every later line uses it,
                         ' including the frame drawn at the end.
@@ -655,11 +655,11 @@ Public Class BP_ScatterAVGChart
                         PointSize = 0
                         oSolidBrush.Color = Color.Green
 
-                        oG.FillPolygon(oSolidBrush, getPointArry(Xb, YAxisPoint(DiaMinPoint(PI)), 10))
+                        oG.FillPolygon(oSolidBrush, getPointDiamondArray(Xb, YAxisPoint(DiaMinPoint(PI)), 10))
                         oSolidBrush.Color = Color.Green
-                        oG.FillPolygon(oSolidBrush, getPointArry_right(Xb, YAxisPoint(DiaMinPoint(PI)), 10))
+                        oG.FillPolygon(oSolidBrush, getCapArray_right(Xb, YAxisPoint(DiaMinPoint(PI)), 10))
                         oSolidBrush.Color = Color.Green
-                        oG.FillPolygon(oSolidBrush, getPointArry_left(Xb, YAxisPoint(DiaMinPoint(PI)), 10))
+                        oG.FillPolygon(oSolidBrush, getCapArray_left(Xb, YAxisPoint(DiaMinPoint(PI)), 10))
                         oPen.Color = Color.Green
                         oG.DrawLine(oPen, Xb + 10, YAxisPoint(DiaAVGPoint(PI)) - PointSize + 3, Xb + 10, YAxisPoint(DiaMinPoint(PI)))
                         oG.DrawString(DiaMinPoint(PI), oFont, oSolidBrush_Min, Xb + PointSize2 * 5, YAxisPoint(DiaMinPoint(PI) - 0))
@@ -669,7 +669,7 @@ Public Class BP_ScatterAVGChart
 
                         oSolidBrush.Color = Color.Blue
                         PointSize = 3
-                        oG.FillPolygon(oSolidBrush, getPointArry(Xb, YAxisPoint(DiaAVGPoint(PI)), 10))
+                        oG.FillPolygon(oSolidBrush, getPointDiamondArray(Xb, YAxisPoint(DiaAVGPoint(PI)), 10))
                         AddAVGHashTable(Xb, YAxisPoint(DiaAVGPoint(PI)) - PointSize2, DiaAVGPoint(PI).ToString)
                         oG.DrawString(Math.Round(DiaAVGPoint(PI)), oFont, oSolidBrush_AVG, Xb + PointSize2 * 5, YAxisPoint(DiaAVGPoint(PI) + (PointSize2 * 2)))
 
@@ -697,13 +697,13 @@ Public Class BP_ScatterAVGChart
                         ' Draw Max Point
                         oSolidBrush.Color = Color.Red
 
-                        oG.FillPolygon(oSolidBrush, getPointArry(Xb, YAxisPoint(SysMaxPoint(PI)), -10))
+                        oG.FillPolygon(oSolidBrush, getPointDiamondArray(Xb, YAxisPoint(SysMaxPoint(PI)), -10))
 
                         oSolidBrush.Color = Color.Red
-                        oG.FillPolygon(oSolidBrush, getPointArry_right(Xb, YAxisPoint(SysMaxPoint(PI)), -10))
+                        oG.FillPolygon(oSolidBrush, getCapArray_right(Xb, YAxisPoint(SysMaxPoint(PI)), -10))
 
                         oSolidBrush.Color = Color.Red
-                        oG.FillPolygon(oSolidBrush, getPointArry_left(Xb, YAxisPoint(SysMaxPoint(PI)), -10))
+                        oG.FillPolygon(oSolidBrush, getCapArray_left(Xb, YAxisPoint(SysMaxPoint(PI)), -10))
 
                         oPen.Color = Color.Red
                         oPen.Width = 2
@@ -716,13 +716,13 @@ Public Class BP_ScatterAVGChart
                         PointSize = 0
                         oSolidBrush.Color = Color.Green
 
-                        oG.FillPolygon(oSolidBrush, getPointArry(Xb, YAxisPoint(SysMinPoint(PI)), -10))
+                        oG.FillPolygon(oSolidBrush, getPointDiamondArray(Xb, YAxisPoint(SysMinPoint(PI)), -10))
 
                         oSolidBrush.Color = Color.Green
-                        oG.FillPolygon(oSolidBrush, getPointArry_right(Xb, YAxisPoint(SysMinPoint(PI)), -10))
+                        oG.FillPolygon(oSolidBrush, getCapArray_right(Xb, YAxisPoint(SysMinPoint(PI)), -10))
 
                         oSolidBrush.Color = Color.Green
-                        oG.FillPolygon(oSolidBrush, getPointArry_left(Xb, YAxisPoint(SysMinPoint(PI)), -10))
+                        oG.FillPolygon(oSolidBrush, getCapArray_left(Xb, YAxisPoint(SysMinPoint(PI)), -10))
 
                         oPen.Color = Color.Green
                         oG.DrawLine(oPen, Xb - 10, YAxisPoint(SysAVGPoint(PI)) - PointSize + 3, Xb - 10, YAxisPoint(SysMinPoint(PI)))
@@ -737,7 +737,7 @@ Public Class BP_ScatterAVGChart
 
                         oSolidBrush.Color = Color.Blue
                         PointSize = 3
-                        oG.FillPolygon(oSolidBrush, getPointArry(Xb, YAxisPoint(SysAVGPoint(PI)), -10))
+                        oG.FillPolygon(oSolidBrush, getPointDiamondArray(Xb, YAxisPoint(SysAVGPoint(PI)), -10))
 
                         AddAVGHashTable(Xb, YAxisPoint(SysAVGPoint(PI)) - PointSize2, SysAVGPoint(PI).ToString)
                         'back part
@@ -826,14 +826,14 @@ Public Class BP_ScatterAVGChart
                         oSolidBrush.Color = Color.Red
 
 
-                        oG.FillPolygon(oSolidBrush, getPointArry(xPIT, YAxisPoint(HeartBeat_Max_Point(PI)), 0))
+                        oG.FillPolygon(oSolidBrush, getPointDiamondArray(xPIT, YAxisPoint(HeartBeat_Max_Point(PI)), 0))
 
                         oSolidBrush.Color = Color.Red
 
-                        oG.FillPolygon(oSolidBrush, getPointArry_right(xPIT, YAxisPoint(HeartBeat_Max_Point(PI)), 0))
+                        oG.FillPolygon(oSolidBrush, getCapArray_right(xPIT, YAxisPoint(HeartBeat_Max_Point(PI)), 0))
                         oSolidBrush.Color = Color.Red
 
-                        oG.FillPolygon(oSolidBrush, getPointArry_left(xPIT, YAxisPoint(HeartBeat_Max_Point(PI)), 0))
+                        oG.FillPolygon(oSolidBrush, getCapArray_left(xPIT, YAxisPoint(HeartBeat_Max_Point(PI)), 0))
                         oPen.Color = Color.Red
                         oPen.Width = 2
 
@@ -844,15 +844,15 @@ Public Class BP_ScatterAVGChart
                         PointSize = 0
                         oSolidBrush.Color = Color.Green
 
-                        oG.FillPolygon(oSolidBrush, getPointArry(xPIT, YAxisPoint(HeartBeat_Min_Point(PI)), 0))
+                        oG.FillPolygon(oSolidBrush, getPointDiamondArray(xPIT, YAxisPoint(HeartBeat_Min_Point(PI)), 0))
 
                         oSolidBrush.Color = Color.Green
 
-                        oG.FillPolygon(oSolidBrush, getPointArry_right(xPIT, YAxisPoint(HeartBeat_Min_Point(PI)), 0))
+                        oG.FillPolygon(oSolidBrush, getCapArray_right(xPIT, YAxisPoint(HeartBeat_Min_Point(PI)), 0))
 
                         oSolidBrush.Color = Color.Green
 
-                        oG.FillPolygon(oSolidBrush, getPointArry_left(xPIT, YAxisPoint(HeartBeat_Min_Point(PI)), 0))
+                        oG.FillPolygon(oSolidBrush, getCapArray_left(xPIT, YAxisPoint(HeartBeat_Min_Point(PI)), 0))
 
                         oPen.Color = Color.Green
 
@@ -863,7 +863,7 @@ Public Class BP_ScatterAVGChart
                         oSolidBrush.Color = Color.Blue
                         PointSize = 3
 
-                        oG.FillPolygon(oSolidBrush, getPointArry(xPIT, YAxisPoint(HeartBeat_AVG_Point(PI)), 0))
+                        oG.FillPolygon(oSolidBrush, getPointDiamondArray(xPIT, YAxisPoint(HeartBeat_AVG_Point(PI)), 0))
 
                         AddAVGHashTable(xPIT - PointSize2, YAxisPoint(HeartBeat_AVG_Point(PI)) - PointSize2, HeartBeat_AVG_Point(PI).ToString)
 
@@ -1030,35 +1030,35 @@ Public Class BP_ScatterAVGChart
     End Sub
 
     '!--------------------------------------------------------------------------------------------
-    '! Function : getPointArry_0 and its kin
+    '! Function : getDiamondArray and its kin
     '! Abstract : The corners of one mark, for FillPolygon.
     '!--------------------------------------------------------------------------------------------
-    Private Function getPointArry_0(ByVal x As Single, ByVal y As Single, ByVal size As Single) As PointF()
+    Private Function getDiamondArray(ByVal x As Single, ByVal y As Single, ByVal size As Single) As PointF()
         ' A diamond whose left corner is (x, y), size px from its centre to each corner.
         Return New PointF() {New PointF(x, y), New PointF(x + size, y - size), New PointF(x + 2 * size, y), New PointF(x + size, y + size)}
     End Function
 
-    Private Function getPointArry2(ByVal x As Single, ByVal y As Single) As PointF()
+    Private Function getAVGDiamondArray(ByVal x As Single, ByVal y As Single) As PointF()
         ' The same diamond centred on (x, y), half-size PointSize2: the SYS average legend mark.
-        Return getPointArry_0(x - PointSize2, y, PointSize2)
+        Return getDiamondArray(x - PointSize2, y, PointSize2)
     End Function
 
-    Private Function getPointArry(ByVal x As Single, ByVal y As Single, ByVal shift As Single) As PointF()
+    Private Function getPointDiamondArray(ByVal x As Single, ByVal y As Single, ByVal shift As Single) As PointF()
         ' A diamond centred on (x + shift, y), half-size PointSize; with PointSize 0 it is empty.
-        Return getPointArry_0(x + shift - PointSize, y, PointSize)
+        Return getDiamondArray(x + shift - PointSize, y, PointSize)
     End Function
 
-    Private Function getPointArry_right(ByVal x As Single, ByVal y As Single, ByVal shift As Single) As PointF()
+    Private Function getCapArray_right(ByVal x As Single, ByVal y As Single, ByVal shift As Single) As PointF()
         ' The right half of the flat cap at a whisker's end.
         Return New PointF() {New PointF(x + shift, y - 2), New PointF(x + shift + PointSize2, y), New PointF(x + shift, y + 2)}
     End Function
 
-    Private Function getPointArry_left(ByVal x As Single, ByVal y As Single, ByVal shift As Single) As PointF()
-        ' The left half of the cap, the mirror of getPointArry_right.
+    Private Function getCapArray_left(ByVal x As Single, ByVal y As Single, ByVal shift As Single) As PointF()
+        ' The left half of the cap, the mirror of getCapArray_right.
         Return New PointF() {New PointF(x + shift, y - 2), New PointF(x + shift - PointSize2, y), New PointF(x + shift, y + 2)}
     End Function
 
-    Private Function getPointArry_3(ByVal x As Single, ByVal y As Single, ByVal size As Single) As PointF()
+    Private Function getTriangleArray(ByVal x As Single, ByVal y As Single, ByVal size As Single) As PointF()
         ' A triangle centred on (x, y), pointing up: the diastolic mark.
         Return New PointF() {New PointF(x, y - size), New PointF(x - size, y + size), New PointF(x + size, y + size)}
     End Function

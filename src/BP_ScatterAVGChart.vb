@@ -389,28 +389,28 @@ Public Class BP_ScatterAVGChart
             oG.FillRectangle(oSolidBrush, LBoundary, UBoundary, PictureMain.Width - (LBoundary + RBoundary), PictureMain.Height - (UBoundary + DBoundary))
             Dim xname_font As New Font("Arial", 10, FontStyle.Bold)
 
-            Dim name_height As Single = (PictureMain.Width - (LBoundary + RBoundary)) / 2 + LBoundary
-            name_height -= oG.MeasureString(XLabel, oFont).Width / 2
+            Dim xname_left As Single = (PictureMain.Width - (LBoundary + RBoundary)) / 2 + LBoundary
+            xname_left -= oG.MeasureString(XLabel, oFont).Width / 2
             oSolidBrush.Color = UnitTitleColor
             If ShowLegend = False Then
-                oG.DrawString(XLabel, xname_font, oSolidBrush, name_height, PictureMain.Height - 20)
+                oG.DrawString(XLabel, xname_font, oSolidBrush, xname_left, PictureMain.Height - 20)
 
             ElseIf ShowLegend = True Then
                 ' With a legend, the X label sits 30 px below the bottom of the plot, above the
                 ' legend box.
-                oG.DrawString(XLabel, xname_font, oSolidBrush, name_height, YAxisPoint(0) + 30)
+                oG.DrawString(XLabel, xname_font, oSolidBrush, xname_left, YAxisPoint(0) + 30)
             End If
 
 
-            Dim yname_height As Single = (PictureMain.Height - (UBoundary + DBoundary)) / 2 + UBoundary
+            Dim yname_top As Single = (PictureMain.Height - (UBoundary + DBoundary)) / 2 + UBoundary
             ' The Y label is vertical, so half of its width is subtracted to centre it along the
             ' plot height.
-            yname_height -= oG.MeasureString(YLabel, oFont).Width / 2
-            Dim xString As New System.Drawing.StringFormat
-            xString.FormatFlags = StringFormatFlags.DirectionVertical
-            oG.DrawString(YLabel, xname_font, oSolidBrush, 3, yname_height, xString)
+            yname_top -= oG.MeasureString(YLabel, oFont).Width / 2
+            Dim yname_format As New System.Drawing.StringFormat
+            yname_format.FormatFlags = StringFormatFlags.DirectionVertical
+            oG.DrawString(YLabel, xname_font, oSolidBrush, 3, yname_top, yname_format)
             xname_font.Dispose()
-            xString.Dispose()
+            yname_format.Dispose()
 
 
             ' The heart-rate modes also count the AddPoint_HeartBeat columns.
@@ -481,7 +481,7 @@ Public Class BP_ScatterAVGChart
             Next
 
 
-            Dim label As Single, dot As Single
+            Dim label_width As Single, dot As Single
 
             Dim xxtext As String
 
@@ -489,13 +489,13 @@ Public Class BP_ScatterAVGChart
             Dim XCount2 As Short = 1
             For Each xxtext In DrawXLabel
                 oSolidBrush.Color = LabelColor
-                label = oG.MeasureString(xxtext, oFont).Width
-                If label < XPoint Then
+                label_width = oG.MeasureString(xxtext, oFont).Width
+                If label_width < XPoint Then
                     ' The label is centred in column XCount2, counted from 1: its right edge minus
                     ' half a column minus half the text width.
-                    oG.DrawString(xxtext, oFont, oSolidBrush, XCount2 * XPoint + LBoundary - XPoint / 2 - label / 2, YAxisPoint(0) + 6)
-                ElseIf XCount2 Mod Math.Ceiling(label / XPoint) = 1 Then
-                    oG.DrawString(xxtext, oFont, oSolidBrush, XCount2 * XPoint + LBoundary - XPoint / 2 - label / 2, YAxisPoint(0) + 6)
+                    oG.DrawString(xxtext, oFont, oSolidBrush, XCount2 * XPoint + LBoundary - XPoint / 2 - label_width / 2, YAxisPoint(0) + 6)
+                ElseIf XCount2 Mod Math.Ceiling(label_width / XPoint) = 1 Then
+                    oG.DrawString(xxtext, oFont, oSolidBrush, XCount2 * XPoint + LBoundary - XPoint / 2 - label_width / 2, YAxisPoint(0) + 6)
                 End If
 
 
@@ -764,12 +764,12 @@ Public Class BP_ScatterAVGChart
                 ' keys in the same order.
                 For Each hbtext As String In DrawXLabel_HeartBeat
                     oSolidBrush.Color = LabelColor
-                    label = oG.MeasureString(hbtext, oFont).Width
-                    If label < XPoint Then
+                    label_width = oG.MeasureString(hbtext, oFont).Width
+                    If label_width < XPoint Then
 
-                        oG.DrawString(hbtext, oFont, oSolidBrush, XCount2 * XPoint + LBoundary - XPoint / 2 - label / 2, YAxisPoint(0) + 6)
-                    ElseIf XCount2 Mod Math.Ceiling(label / XPoint) = 1 Then
-                        oG.DrawString(hbtext, oFont, oSolidBrush, XCount2 * XPoint + LBoundary - XPoint / 2 - label / 2, YAxisPoint(0) + 6)
+                        oG.DrawString(hbtext, oFont, oSolidBrush, XCount2 * XPoint + LBoundary - XPoint / 2 - label_width / 2, YAxisPoint(0) + 6)
+                    ElseIf XCount2 Mod Math.Ceiling(label_width / XPoint) = 1 Then
+                        oG.DrawString(hbtext, oFont, oSolidBrush, XCount2 * XPoint + LBoundary - XPoint / 2 - label_width / 2, YAxisPoint(0) + 6)
                     End If
                     dot = XPoint / (DrawPoint_HeartBeat(hbtext).Count + 1)
                     PointSize = 1

@@ -625,7 +625,7 @@ Public Class BP_ScatterAVGChart
                 ' DiaMaxPoint and DiaMinPoint must hold at least as many entries as DiaAVGPoint. A
                 ' shorter list throws here, and DrawGraph returns False with the chart only partly
                 ' drawn. An empty list gives an upper bound of -1, so the loop is skipped.
-                For PI As Short = 0 To CShort(DiaAVGPoint.Count - 1)
+                For PI As Short = 0 To DiaAVGPoint.Count - 1
                     Dim Xb As Single = LBoundary + XPoint * PI + XPoint / 2 - PointSize2
 
 
@@ -688,7 +688,7 @@ Public Class BP_ScatterAVGChart
                 ' Systolic markers are drawn 10 px left of the column centre and their labels
                 ' PointSize2*10 = 40 px left. Diastolic markers sit to the right, so the two
                 ' series do not overlap.
-                For PI As Short = 0 To CShort(SysAVGPoint.Count - 1)
+                For PI As Short = 0 To SysAVGPoint.Count - 1
                     Dim Xb As Single = LBoundary + XPoint * PI + XPoint / 2 - PointSize2
                     PointSize = 0
                     If SysAVGPoint(PI) > 0 Then
@@ -815,7 +815,7 @@ Public Class BP_ScatterAVGChart
             If Draw_normal_AVG_type = 4 Then
                 oSolidBrush.Color = Sys_AVGPointColor
                 Dim xPIT As Single
-                For PI As Short = 0 To CShort(HeartBeat_AVG_Point.Count - 1)
+                For PI As Short = 0 To HeartBeat_AVG_Point.Count - 1
                     xPIT = LBoundary + XPoint * PI + XPoint / 2 - PointSize2
 
 
@@ -936,7 +936,7 @@ Public Class BP_ScatterAVGChart
     End Function
 
     Private Function YAxisPoint(ByVal y As Single) As Single
-        Dim chartHeight As Object = PictureMain.Height - (UBoundary + DBoundary)
+        Dim chartHeight As Single = PictureMain.Height - (UBoundary + DBoundary)
         ' Converts a value to a pixel row, with 0 at the bottom of the plot and Yscale_Max at
         ' UBoundary. For example Height 300, UBoundary 20 and DBoundary 50 give chartHeight 230;
         ' with YPoint 0.767, a value of 120 maps to 20 + 230 - 92 = 158.
@@ -978,18 +978,18 @@ Public Class BP_ScatterAVGChart
         ' and w 60 give i = 40, so x = 380 - 70 = 310.
         i = (x + w) - PictureMain.Width
         If i > 0 Then
-            MouseLabelX = CShort(x - (30 + i))
+            MouseLabelX = x - (30 + i)
         Else
-            MouseLabelX = CShort(x - 30)
+            MouseLabelX = x - 30
         End If
     End Function
     Private Function MouseLabelY(ByVal y As UInt16, ByVal h As UInt16) As Short
         Dim i As Integer
         i = (y + h) - PictureMain.Height
         If i > 0 Then
-            MouseLabelY = CShort(y - 26)
+            MouseLabelY = y - 26
         Else
-            MouseLabelY = CShort(y + 26)
+            MouseLabelY = y + 26
         End If
     End Function
 

@@ -675,13 +675,6 @@ Public Class BP_ScatterAVGChart
 
 
                     End If
-                    oPen.Color = Dia_AVGPointColor
-                    If PI < DiaAVGPoint.Count - 1 Then
-
-                        If (DiaAVGPoint(PI)) > 0 AndAlso DiaAVGPoint(PI + 1) > 0 Then
-                        End If
-
-                    End If
 
                 Next
                 oSolidBrush.Color = Sys_AVGPointColor
@@ -743,11 +736,6 @@ Public Class BP_ScatterAVGChart
                         'back part
                         oG.DrawString(Math.Round(SysAVGPoint(PI)), oFont, oSolidBrush_AVG, Xb - (PointSize2 * 5) * 2, YAxisPoint(SysAVGPoint(PI) + (PointSize2 * 2)))
 
-                    End If
-                    oPen.Color = Sys_AVGPointColor
-                    If PI < SysAVGPoint.Count - 1 Then
-                        If (SysAVGPoint(PI)) > 0 AndAlso SysAVGPoint(PI + 1) > 0 Then
-                        End If
                     End If
 
 
@@ -869,14 +857,6 @@ Public Class BP_ScatterAVGChart
 
                         oG.DrawString(Math.Round(HeartBeat_AVG_Point(PI)), oFont, oSolidBrush_AVG, xPIT + PointSize2 * 5, YAxisPoint(HeartBeat_AVG_Point(PI) + (PointSize2 * 2)))
 
-
-                    End If
-                    oPen.Color = Sys_AVGPointColor
-                    If PI < HeartBeat_AVG_Point.Count - 1 Then
-
-                        If HeartBeat_AVG_Point(PI) > 0 AndAlso HeartBeat_AVG_Point(PI + 1) > 0 Then
-
-                        End If
 
                     End If
 

@@ -763,16 +763,11 @@ Public Class BP_ScatterAVGChart
                     PointSize = 1
                     For yCount As UInt16 = 1 To DrawPoint_HeartBeat(hbtext).Count
                         If DrawPoint_HeartBeat(hbtext)(yCount - 1).HeartBeatValue >= 0 Then
-                            Dim HeartBeatData As HeartBeatPointData = DrawPoint_HeartBeat(hbtext)(yCount - 1)
+                            oSolidBrush.Color = Color.LightSeaGreen
 
-                            If HeartBeatData.HeartBeatValue >= 0 Then
-                                oSolidBrush.Color = Color.LightSeaGreen
-
-                                oG.FillEllipse(oSolidBrush, LBoundary + (dot * yCount + XPoint * (XCount2 - 1)) - PointSize, YAxisPoint(DrawPoint_HeartBeat(hbtext)(yCount - 1).HeartBeatValue) - PointSize, PointSize * 4, PointSize * 4)
-                                Dim str As String = DrawPoint_HeartBeat(hbtext)(yCount - 1).MDate + " " + DrawPoint_HeartBeat(hbtext)(yCount - 1).HeartBeatValue.ToString
-                                AddHashTable(LBoundary + (dot * yCount + XPoint * (XCount2 - 1)) - PointSize, YAxisPoint(DrawPoint_HeartBeat(hbtext)(yCount - 1).HeartBeatValue) - PointSize, str)
-
-                            End If
+                            oG.FillEllipse(oSolidBrush, LBoundary + (dot * yCount + XPoint * (XCount2 - 1)) - PointSize, YAxisPoint(DrawPoint_HeartBeat(hbtext)(yCount - 1).HeartBeatValue) - PointSize, PointSize * 4, PointSize * 4)
+                            Dim str As String = DrawPoint_HeartBeat(hbtext)(yCount - 1).MDate + " " + DrawPoint_HeartBeat(hbtext)(yCount - 1).HeartBeatValue.ToString
+                            AddHashTable(LBoundary + (dot * yCount + XPoint * (XCount2 - 1)) - PointSize, YAxisPoint(DrawPoint_HeartBeat(hbtext)(yCount - 1).HeartBeatValue) - PointSize, str)
 
                         End If
                     Next
